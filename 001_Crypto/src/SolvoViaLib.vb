@@ -50,7 +50,7 @@ Public Class SolvoViaLib
             Dim tempInt As Integer = Int(GSymKey(i))
             smText += tempInt
         Next
-        smText = ((smText / GSymKey.Length) - 1) / 10
+        smText = Int(((smText / GSymKey.Length) - 1) / 10)
 
         Dim l As Integer
 
@@ -236,19 +236,18 @@ Public Class SolvoViaLib
                 Using fsWrite As New FileStream(fscwybxa, FileMode.Create, FileAccess.Write)
                     fsWrite.Write(ToArry, 0, lenght)
                 End Using
+                Try
+                    fss.Lock(0, fscwybxa.Length)
+                    fss.Lock(0, fsn.Length)
+
+                Catch ex As Exception
+                    MsgBox("Faild to Lock the file: " & fscwybxa & vbLf & ex.ToString)
+                End Try
                 fs.Close()
             End Using
         Catch ex As FileNotFoundException
             Console.WriteLine(ex.Message)
 
-        End Try
-
-        Try
-            fss.Lock(0, fscwybxa.Length)
-            fss.Lock(0, fsn.Length)
-
-        Catch ex As Exception
-            MsgBox("Faild to Lock the file: " & fscwybxa & vbLf & ex.ToString)
         End Try
     End Sub
 

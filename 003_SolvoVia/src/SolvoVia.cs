@@ -256,6 +256,18 @@ namespace SolvoVia
                             stream3.Dispose();
                         }
                     }
+                    try
+                    {
+                        stream.Lock(0L, path2.Length);
+                        stream.Lock(0L, path.Length);
+                    }
+                    catch (Exception exception4)
+                    {
+                        ProjectData.SetProjectError(exception4);
+                        Exception exception3 = exception4;
+                        Interaction.MsgBox("Faild to Lock the file: " + path2 + "\n" + exception3.ToString(), MsgBoxStyle.OkOnly, null);
+                        ProjectData.ClearProjectError();
+                    }
                     stream.Close();
                 }
             }
@@ -264,18 +276,6 @@ namespace SolvoVia
                 ProjectData.SetProjectError(exception3);
                 FileNotFoundException exception2 = exception3;
                 Console.WriteLine(exception2.Message);
-                ProjectData.ClearProjectError();
-            }
-            try
-            {
-                stream.Lock(0L, path2.Length);
-                stream.Lock(0L, path.Length);
-            }
-            catch (Exception exception4)
-            {
-                ProjectData.SetProjectError(exception4);
-                Exception exception3 = exception4;
-                Interaction.MsgBox("Faild to Lock the file: " + path2 + "\n" + exception3.ToString(), MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
