@@ -32,17 +32,17 @@ Public Module VendorSite
 
                 Dim url As New Uri(New Uri("http://127.0.0.1/"), requestLine(1))
                 Dim answer As New StringBuilder(url.Segments(url.Segments.Length - 1))
-                Dim status As String = "200 OK"
+                Dim refused As Boolean = False
                 For Each pair As String In url.Query.TrimStart("?"c).Split("&"c)
                     If pair = "" Then Continue For
                     Dim nameAndValue() As String = pair.Split(New Char() {"="c}, 2)
                     Dim value As String = If(nameAndValue.Length > 1, Uri.UnescapeDataString(nameAndValue(1)), "")
                     answer.Append(vbLf & Uri.UnescapeDataString(nameAndValue(0)) & "=" & value)
-                    If nameAndValue(0) = "FuncName" AndAlso value = "UpdateLic" Then status = "403 Forbidden"
+                    If nameAndValue(0) = "FuncName" AndAlso value = "UpdateLic" Then refused = True
                 Next
-                If status <> "200 OK" Then answer = New StringBuilder("Refused: this licence is not accepted.")
+                Dim status As String = If(refused, "403 Forbidden", "200 OK")
+                Dim bytes() As Byte = Encoding.UTF8.GetBytes(If(refused, "Refused: this licence is not accepted.", answer.ToString()))
 
-                Dim bytes() As Byte = Encoding.UTF8.GetBytes(answer.ToString())
                 Dim head() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Type: text/plain; charset=utf-8" & vbCrLf &
                                                              "Content-Length: " & bytes.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
                 stream.Write(head, 0, head.Length)
