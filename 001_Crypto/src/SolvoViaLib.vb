@@ -37,7 +37,7 @@ Public Class SolvoViaLib
             Next
             Return mText
         Catch ex As Exception
-            Return mText
+            Throw
         End Try
     End Function
 
@@ -180,7 +180,7 @@ Public Class SolvoViaLib
 
     Public Sub Newfile(ByVal path1 As String, ByVal path2 As String, ByVal RdOWr As Boolean)
         ' path1 = file is read  path2 = file is write
-        Dim fss As New FileStream(path1, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+        Dim fss As New FileStream(path1, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
         Dim fsn As String = path1
         Dim ScarrNew() As Byte
         Dim ScarrOld() As Byte
@@ -193,12 +193,14 @@ Public Class SolvoViaLib
         If File.Exists(path2) Then File.Delete(path2)
         If Not File.Exists(path1) Then
             MsgBox("Fatal Error from Newfile:  Specified input file does not exist." & path1)
+            fss.Close()
             Exit Sub
         End If
         Try
-            fss.Unlock(0, fss.Length)
+            fss.Lock(0, fss.Length)
         Catch ex As Exception
             MsgBox("Faild to Lock the file: " & path1 & vbLf & ex.ToString)
+            fss.Close()
             Exit Sub
         End Try
 
@@ -237,8 +239,7 @@ Public Class SolvoViaLib
                     fsWrite.Write(ToArry, 0, lenght)
                 End Using
                 Try
-                    fss.Lock(0, fscwybxa.Length)
-                    fss.Lock(0, fsn.Length)
+                    fss.Unlock(0, fss.Length)
 
                 Catch ex As Exception
                     MsgBox("Faild to Lock the file: " & fscwybxa & vbLf & ex.ToString)

@@ -20,6 +20,11 @@ Public Class SolvoViaLibTests
     End Sub
 
     <Fact>
+    Public Sub TextTheShiftTakesPast255IsRefused()
+        Assert.Throws(Of ArgumentException)(Function() Cipher.DeanCrypt(Key, "pizza"))
+    End Sub
+
+    <Fact>
     Public Sub ListIsEncryptedInReverseOrderAndComesBack()
         Dim plain() As String = {"one", "two", "three"}
         Dim secret() As String = Nothing
@@ -51,6 +56,17 @@ Public Class SolvoViaLibTests
         Cipher.Newfile(source, copy, False)
         Assert.Equal(New Byte() {1, 2, 3, 4}, File.ReadAllBytes(copy))
         File.Delete(source)
+        File.Delete(copy)
+    End Sub
+
+    <Fact>
+    Public Sub MissingInputFileIsNotCreatedAndOutputIsKept()
+        Dim source As String = Path.GetTempFileName()
+        Dim copy As String = Path.GetTempFileName()
+        File.Delete(source)
+        Assert.Throws(Of FileNotFoundException)(Sub() Cipher.Newfile(source, copy, True))
+        Assert.False(File.Exists(source))
+        Assert.True(File.Exists(copy))
         File.Delete(copy)
     End Sub
 End Class

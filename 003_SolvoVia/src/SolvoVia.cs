@@ -65,7 +65,7 @@ namespace SolvoVia
                 ProjectData.SetProjectError(exception1);
                 Exception exception = exception1;
                 ProjectData.ClearProjectError();
-                str = mText;
+                throw;
             }
             return str;
         }
@@ -114,6 +114,7 @@ namespace SolvoVia
                 ProjectData.SetProjectError(exception1);
                 Exception exception = exception1;
                 ProjectData.ClearProjectError();
+                throw;
             }
             return mText;
         }
@@ -176,7 +177,7 @@ namespace SolvoVia
 
         public void NewfileSec(string path1, string path2, bool RdOWr)
         {
-            FileStream stream = new FileStream(path1, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+            FileStream stream = new FileStream(path1, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite);
             string path = path1;
             byte[] buffer = new byte[0x401];
             byte[] buffer2 = new byte[0x401];
@@ -187,11 +188,12 @@ namespace SolvoVia
             if (!System.IO.File.Exists(path1))
             {
                 Interaction.MsgBox("Fatal Error from Newfile:  Specified input file does not exist." + path1, MsgBoxStyle.OkOnly, null);
+                stream.Close();
                 return;
             }
             try
             {
-                stream.Unlock(0L, stream.Length);
+                stream.Lock(0L, stream.Length);
             }
             catch (Exception exception1)
             {
@@ -199,6 +201,7 @@ namespace SolvoVia
                 Exception exception = exception1;
                 Interaction.MsgBox("Faild to Lock the file: " + path1 + "\n" + exception.ToString(), MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
+                stream.Close();
                 return;
             }
             try
@@ -258,8 +261,7 @@ namespace SolvoVia
                     }
                     try
                     {
-                        stream.Lock(0L, path2.Length);
-                        stream.Lock(0L, path.Length);
+                        stream.Unlock(0L, stream.Length);
                     }
                     catch (Exception exception4)
                     {

@@ -24,6 +24,13 @@ namespace SolvoVia.Tests
         }
 
         [Fact]
+        public void TextTheShiftTakesPast255IsRefused()
+        {
+            Assert.Throws<System.ArgumentException>(() => cipher.DeanCrypt(key, "pizza"));
+            Assert.Throws<System.ArgumentException>(() => cipher.DeanDeCrypt(key, "pizza"));
+        }
+
+        [Fact]
         public void ListIsEncryptedInReverseOrderAndComesBack()
         {
             string[] plain = { "one", "two", "three" };
@@ -47,6 +54,18 @@ namespace SolvoVia.Tests
             cipher.NewfileSec(source, copy, false);
             Assert.Equal(new byte[] { 1, 2, 3, 4 }, File.ReadAllBytes(copy));
             File.Delete(source);
+            File.Delete(copy);
+        }
+
+        [Fact]
+        public void MissingInputFileIsNotCreatedAndOutputIsKept()
+        {
+            string source = Path.GetTempFileName();
+            string copy = Path.GetTempFileName();
+            File.Delete(source);
+            Assert.Throws<FileNotFoundException>(() => cipher.NewfileSec(source, copy, true));
+            Assert.False(File.Exists(source));
+            Assert.True(File.Exists(copy));
             File.Delete(copy);
         }
     }
