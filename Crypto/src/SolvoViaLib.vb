@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Imports System.IO
 
 
@@ -72,9 +70,7 @@ Public Class SolvoViaLib
 
     Public Function EncryptString(ByVal GSymKey() As Byte, ByVal ArrPlainText() As String, ByRef ArryLakhbat() As String, Optional ByVal FileName As String = "") As Boolean
         On Error Resume Next
-        Dim tempText As String = ""
         Dim arryByte() As String = Nothing
-        Dim tempKey As String = ""
         Call Me.NewEncrypt(GSymKey, ArrPlainText, arryByte)
         kk = 0
         ReDim ArryLakhbat(0)
@@ -93,7 +89,6 @@ Public Class SolvoViaLib
             FileOpen(1, FileName, OpenMode.Output)
             kk = 0
             While kk <= ArryLakhbat.Length - 1
-                ArryLakhbat(kk) = ArryLakhbat(kk)
                 Write(1, ArryLakhbat(kk))
                 kk = kk + 1
             End While
@@ -105,12 +100,6 @@ Public Class SolvoViaLib
 
     Public Function DecryptString(ByVal GSymKey() As Byte, ByVal ArryLakhbat() As String, ByRef ArrPlainText() As String, Optional ByVal FileName As String = "") As Boolean
         On Error Resume Next
-        Dim tempStr As String = ""
-        Dim arryByte() As Byte = Nothing
-        Dim tempKey As String = ""
-
-
-        ReDim arryByte(0)
 
 
         kk = 0
@@ -137,17 +126,13 @@ Public Class SolvoViaLib
                     Optional ByRef OutArray() As String = Nothing, Optional ByVal RdOWr As Boolean = True, _
                     Optional ByRef numBytesRead As Integer = 0)
 
-        Dim tmp(0) As Byte
-        Dim ii, i, k As Integer
+        Dim ii, i As Integer
         ii = InArray.Length - 1
-        i = 0
-        k = 1
         Try
             numBytesRead = InArray.Length
 
             ReDim Preserve OutArray(numBytesRead - 1)
             For i = 0 To numBytesRead - 1
-                ReDim Preserve tmp(i)
                 OutArray(ii) = DeanCrypt(GSymKey, InArray(i))
                 ii = ii - 1
             Next i
@@ -159,17 +144,13 @@ Public Class SolvoViaLib
     Public Sub NewDecrypt(ByVal GSymKey() As Byte, Optional ByRef InArray() As String = Nothing, _
              Optional ByRef OutArray() As String = Nothing, Optional ByVal RdOWr As Boolean = True, _
              Optional ByRef numBytesRead As Integer = 0)
-        Dim tmp(0) As Byte
-        Dim ii, i, k As Integer
+        Dim ii, i As Integer
         ii = InArray.Length - 1
-        i = 0
-        k = 1
         Try
             numBytesRead = InArray.Length
 
             ReDim Preserve OutArray(numBytesRead - 1)
             For i = 0 To numBytesRead - 1
-                ReDim Preserve tmp(i)
                 OutArray(ii) = DeanDeCrypt(GSymKey, InArray(i))
                 ii = ii - 1
             Next i
@@ -181,15 +162,6 @@ Public Class SolvoViaLib
     Public Sub Newfile(ByVal path1 As String, ByVal path2 As String, ByVal RdOWr As Boolean)
         ' path1 = file is read  path2 = file is write
         Dim fss As New FileStream(path1, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-        Dim fsn As String = path1
-        Dim ScarrNew() As Byte
-        Dim ScarrOld() As Byte
-
-        Dim fscwybxa As String = path2
-
-        ReDim ScarrNew(1024)
-        ReDim ScarrOld(1024)
-
         If File.Exists(path2) Then File.Delete(path2)
         If Not File.Exists(path1) Then
             MsgBox("Fatal Error from Newfile:  Specified input file does not exist." & path1)
@@ -235,14 +207,14 @@ Public Class SolvoViaLib
                         iii = iii + 1
                     Next i
                 End If
-                Using fsWrite As New FileStream(fscwybxa, FileMode.Create, FileAccess.Write)
+                Using fsWrite As New FileStream(path2, FileMode.Create, FileAccess.Write)
                     fsWrite.Write(ToArry, 0, lenght)
                 End Using
                 Try
                     fss.Unlock(0, fss.Length)
 
                 Catch ex As Exception
-                    MsgBox("Faild to Lock the file: " & fscwybxa & vbLf & ex.ToString)
+                    MsgBox("Faild to Lock the file: " & path2 & vbLf & ex.ToString)
                 End Try
                 fs.Close()
             End Using
