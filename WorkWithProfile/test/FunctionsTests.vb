@@ -114,7 +114,7 @@ Public Class FunctionsTests
     End Sub
 
     <Fact>
-    Public Sub EmptyDomainGivesTheJobsOwnError()
+    Public Sub EmptyDomainGivesEachCallsOwnError()
         Calls.GetPrice("", "A1", Key)
         Assert.Equal("Error:  The name of domain is wrong! ", Calls.Result)
         Calls.GetCompanyID("", "AF1", "C1", Key)
