@@ -20,7 +20,6 @@ namespace SolvoVia
 
         public string DeanCrypt(byte[] GSymKey, string mText)
         {
-            string result;
             int smText = 1;
             string temp = mText;
             try
@@ -53,7 +52,7 @@ namespace SolvoVia
                     StringType.MidStmtStr(ref mText, i, 1, Conversions.ToString(Strings.Chr(Conversions.ToInteger(temp))));
                     i++;
                 }
-                result = mText;
+                return mText;
             }
             catch (Exception exception)
             {
@@ -61,7 +60,6 @@ namespace SolvoVia
                 ProjectData.ClearProjectError();
                 throw;
             }
-            return result;
         }
 
         public string DeanDeCrypt(byte[] GSymKey, string mText)
